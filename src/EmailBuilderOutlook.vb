@@ -132,8 +132,7 @@ Public Class EmailBuilderOutlook
             outlookApp = Marshal.GetActiveObject("Outlook.Application")
         Catch ex As System.Exception
             ' Ak Outlook nebeží, vytvoríme novú inštanciu
-            Dim outlookType As Type = Marshal.GetTypeFromCLSID(New Guid("0006F03A-0000-0000-C000-000000000046"))
-            outlookApp = Activator.CreateInstance(outlookType)
+            outlookApp = CreateObject("Outlook.Application")
         End Try
 
         ' Vytvoríme e-mailovú správu

@@ -21,6 +21,58 @@ Partial Public Class F_PracPost
    Private _n As Integer = 0
    Private _ObnovitZoznam As Boolean = False
 
+   ''' <summary>
+   ''' 1 = nový post, ešte neuložený; 0 = uložený.
+   ''' </summary>
+   Public Property n() As Integer
+      Get
+         Return _n
+      End Get
+      Set(ByVal value As Integer)
+         _n = value
+      End Set
+   End Property
+
+   Public Property ObnovitZoznam() As Boolean
+      Get
+         Return _ObnovitZoznam
+      End Get
+      Set(ByVal value As Boolean)
+         _ObnovitZoznam = value
+      End Set
+   End Property
+
+   Public WriteOnly Property KodPracPost() As Object
+      Set(ByVal value As Object)
+         _KodPracPost = value
+      End Set
+   End Property
+
+   Public WriteOnly Property KodOdd() As Object
+      Set(ByVal value As Object)
+         _KodOdd = value
+      End Set
+   End Property
+
+   Public WriteOnly Property KodDiv() As Object
+      Set(ByVal value As Object)
+         _KodDiv = value
+      End Set
+   End Property
+
+   Private Sub F_PracPost_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+      KodDivLookUpEdit.Properties.DataSource = F_Main.ParamProg.Divizie
+      KodDivLookUpEdit.Properties.ValueMember = "KodDiv"
+      KodDivLookUpEdit.Properties.DisplayMember = "NazovDivizia"
+      KodOddLookUpEdit.Properties.DataSource = F_Main.ParamProg.Oddelenia
+      KodOddLookUpEdit.Properties.ValueMember = "KodOdd"
+      KodOddLookUpEdit.Properties.DisplayMember = "NazovOdd"
+      NadrPostLookUpEdit.Properties.DataSource = F_Main.ParamProg.PracPosty
+      NadrPostLookUpEdit.Properties.ValueMember = "KodPracPost"
+      NadrPostLookUpEdit.Properties.DisplayMember = "PracPost"
+      load_data()
+   End Sub
+
 
    Public Sub load_data()
       Try
@@ -115,17 +167,51 @@ Partial Public Class F_PracPost
    End Sub
 
 
+   ''' <summary>
+   ''' Počet pracovníkov postu a z nich platných do záložky Pracovníci, napr. "Pracovníci (3/5)".
+   ''' </summary>
+   Private Sub LoadStatistiky()
+      Try
+         Using SqlConnection1 As New SqlClient.SqlConnection(My.Settings.ConnString)
+            Dim cmd As New SqlClient.SqlCommand("SELECT COUNT(*), COUNT(CASE WHEN Aktiv = 1 THEN 1 END) from V_Uzivatelia where KodUziv in (select KodUziv from T_Uzivatel_PracPosty where KodPracPoz = @KodPracPoz)", SqlConnection1)
+            cmd.Parameters.AddWithValue("@KodPracPoz", _KodPracPost)
+            SqlConnection1.Open()
+            Using rd = cmd.ExecuteReader()
+               rd.Read()
+               tabPracovnici.Text = "Pracovníci (" & rd(1) & "/" & rd(0) & ")"
+            End Using
+         End Using
+      Catch ex As Exception
+         M_Rozne.zobr_chybu(Reflection.MethodBase.GetCurrentMethod().Name & vbCrLf & vbCrLf & ex.ToString)
+      End Try
+   End Sub
+
+   Private Sub LoadPodrPosty()
+      V_PracPostyTableAdapter.FillByNadrPost(SQLDataDS.V_PracPosty, _KodPracPost)
+   End Sub
+
+   Public Sub ObnovitPrac(ByVal kodUziv As Object)
+      Dim ids As Integer = gwUziv.FocusedRowHandle
+      LoadPrac()
+      LoadStatistiky()
+      If M_Rozne.prazdna(kodUziv) Then
+         gwUziv.FocusedRowHandle = ids
+      Else
+         gwUziv.FocusedRowHandle = gwUziv.LocateByValue("KodUziv", kodUziv)
+      End If
+   End Sub
+
    'Konstruktor formulara, nova instancia formulara
    Public Sub New(Optional ByVal FormNaObnovu As Form = Nothing)
       InitializeComponent()
       _FormNaObnovu = FormNaObnovu
    End Sub
 
-   Private Sub btStorno_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btStorno_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btStorno.Click
       Me.Close()
    End Sub
 
-   Private Sub BTOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub BTOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTOk.Click
       
       Try
 
@@ -248,7 +334,7 @@ Partial Public Class F_PracPost
 
 
 
-   Private Sub btnPridSubor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnPridSubor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPridSubor.Click
       PridatSubPriamo()
    End Sub
    ''' <summary>
@@ -298,7 +384,7 @@ Partial Public Class F_PracPost
       End Using
    End Sub
 
-   Private Sub btnStiahnutSub_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnStiahnutSub_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStiahnutSub.Click
       StiahSubor()
    End Sub
    Private Sub StiahSubor()
@@ -311,7 +397,7 @@ Partial Public Class F_PracPost
       End Try
    End Sub
 
-   Private Sub btnCopyClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnCopyClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCopyClip.Click
       Try
          If Not M_Rozne.prazdna(gwSubory.GetFocusedRowCellValue(colKodSubor)) Then
             Call M_Subory.UlozDoClipBoardu(gwSubory.GetFocusedRowCellValue(colKodSubor))
@@ -321,7 +407,7 @@ Partial Public Class F_PracPost
       End Try
    End Sub
 
-   Private Sub btnZmazatSub_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnZmazatSub_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnZmazatSub.Click
       ZmazatSub()
    End Sub
    Private Sub ZmazatSub()
@@ -349,7 +435,7 @@ Partial Public Class F_PracPost
    End Sub
 
 
-   Private Sub grSubory_DragDrop(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs)
+   Private Sub grSubory_DragDrop(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles grSubory.DragDrop
       Try
 
          ' A drop onto a new position saves it first, like the add-file button, so the files get a
@@ -379,7 +465,7 @@ Partial Public Class F_PracPost
       End Try
    End Sub
 
-   Private Sub gwSubory_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+   Private Sub gwSubory_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles gwSubory.DoubleClick
       Try
          Dim view As GridView = Me.gwSubory
          ' Hit-testing the mouse position means a double-click on a header, an empty area or the
@@ -394,7 +480,7 @@ Partial Public Class F_PracPost
    End Sub
 
 
-   Private Sub grSubory_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+   Private Sub grSubory_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles grSubory.DragEnter
       Try
          If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             ' The effect is set only for a file list; any other dragged data keeps the default
@@ -406,7 +492,7 @@ Partial Public Class F_PracPost
       End Try
    End Sub
 
-   Private Sub btnOtvSubor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnOtvSubor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOtvSubor.Click
       OtvSubor()
    End Sub
    'otvori vybraty subor
@@ -423,7 +509,7 @@ Partial Public Class F_PracPost
    End Sub
 
 
-   Private Sub btnPridatPrac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnPridatPrac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPridatPrac.Click
       Try
          ' For a new position this click only saves it; the user must click again to choose users.
          If _n = 1 Then 'Novy zoznam, je potrebné najskor ulozit
@@ -483,7 +569,7 @@ Partial Public Class F_PracPost
          Return False
       End Try
    End Function
-   Private Sub btnZmazPrac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+   Private Sub btnZmazPrac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnZmazPrac.Click
       Try
          If Not M_Rozne.prazdna(gwUziv.GetFocusedRowCellValue(colKodUziv)) Then
             DelPrac(gwUziv.GetFocusedRowCellValue(colKodUziv))

@@ -349,7 +349,7 @@ Partial Class F_PracPost
         '
         'KodPracPozTextEdit
         '
-        Me.KodPracPozTextEdit.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.TPracPostyBindingSource, "KodPracPoz", True))
+        Me.KodPracPozTextEdit.DataBindings.Add(New System.Windows.Forms.Binding("EditValue", Me.TPracPostyBindingSource, "KodPracPost", True))
         Me.KodPracPozTextEdit.Location = New System.Drawing.Point(106, 24)
         Me.KodPracPozTextEdit.Name = "KodPracPozTextEdit"
         Me.KodPracPozTextEdit.Properties.ReadOnly = True

@@ -1,0 +1,86 @@
+Imports System.Reflection
+Imports Kusto
+
+Public Class PracPostTests
+
+    <Fact>
+    Public Sub NovyPost_PrazdnyNazovOdmietnuty_SNazvomUlozenyAZoznamObnoveny()
+        Using db As New Databaza(), dialogy As New Dialogy()
+            db.Prihlas()
+            Dim posty = New F_PracPosty()
+            posty.Show()
+            Najdi(Of Button)(posty, "Nový").PerformClick()
+            Dim post = OtvoreneOkno(Of F_PracPost)()
+
+            post.BTOk.PerformClick()
+            Assert.Contains("Chyba: Chyby zadania, doplnte povinné údaje.", dialogy.Hlasenia)
+            Assert.Equal("Zadajte.", post.DxErrorProvider1.GetError(post.PracPostTextEdit))
+            Assert.False(post.IsDisposed)
+            Assert.Equal(0, CInt(db.Hodnota("SELECT COUNT(*) FROM T_PracPosty WHERE Vyt IS NOT NULL AND PracPost = ''")))
+
+            post.PracPostTextEdit.EditValue = "Skladník"
+            post.BTOk.PerformClick()
+            Assert.True(post.IsDisposed)
+            Dim kod = CInt(db.Hodnota("SELECT KodPracPost FROM T_PracPosty WHERE PracPost = 'Skladník'"))
+            Assert.Equal(F_Main.LoginUser.KodUser, CInt(db.Hodnota("SELECT Vyt FROM T_PracPosty WHERE KodPracPost = " & kod)))
+            Assert.IsType(Of DateTime)(db.Hodnota("SELECT DatVyt FROM T_PracPosty WHERE KodPracPost = " & kod))
+            Assert.Equal(kod, posty.Controls.OfType(Of DataGridView)().Single().CurrentRow.Cells("KodPracPost").Value)
+            Assert.Contains(F_Main.ParamProg.PracPosty.Rows.Cast(Of DataRow), Function(r) CInt(r("KodPracPost")) = kod)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PriradenieUzivatela_DruhykratOdmietnute()
+        Using db As New Databaza(), dialogy As New Dialogy()
+            db.Prihlas()
+            Dim kodUziv = CInt(db.Hodnota("SELECT MIN(KodUziv) FROM T_Uzivatelia WHERE Aktiv = 1 AND KodUziv NOT IN (SELECT KodUziv FROM T_Uzivatel_PracPosty WHERE KodPracPoz = 1)"))
+            Dim post = New F_PracPost() With {.KodPracPost = 1}
+            post.Show()
+            For i = 1 To 2
+                dialogy.Ked(Of F_Uzivatelia)(Sub(okno)
+                                                 Dim zoznam = okno.Controls.OfType(Of DataGridView)().Single()
+                                                 zoznam.CurrentCell = zoznam.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(r.Cells("KodUziv").Value) = kodUziv).Cells(1)
+                                                 Najdi(Of Button)(okno, "Priradiť").PerformClick()
+                                             End Sub)
+                post.btnPridatPrac.PerformClick()
+            Next
+            Assert.Equal({"Upozornenie.: Tento užívateľ už je do tejto pracovnej pozície zaradený."}, dialogy.Hlasenia)
+            Assert.Equal(1, CInt(db.Hodnota("SELECT COUNT(*) FROM T_Uzivatel_PracPosty WHERE KodPracPoz = 1 AND KodUziv = " & kodUziv)))
+            Assert.Equal(kodUziv, post.gwUziv.GetFocusedRowCellValue(post.colKodUziv))
+            Assert.Equal($"Pracovníci ({post.SQLDataDS.V_Uzivatelia.Rows.Count}/{db.Hodnota("SELECT COUNT(*) FROM T_Uzivatel_PracPosty WHERE KodPracPoz = 1")})", post.tabPracovnici.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SuborPretiahnuty_UlozenyAZmazany()
+        Using db As New Databaza(), dialogy As New Dialogy(DialogResult.Yes)
+            db.Prihlas()
+            Dim subor = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+            File.WriteAllText(subor, "náplň práce")
+            Dim post = New F_PracPost() With {.KodPracPost = 2}
+            post.Show()
+            Dim pustenie = New DragEventArgs(New DataObject(DataFormats.FileDrop, {subor}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+            GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(post.grSubory, {pustenie})
+
+            Assert.Equal(Path.GetFileName(subor), post.gwSubory.GetFocusedRowCellValue(post.colNazovSuboru))
+            Dim ulozeny = Path.Combine(Global.Kusto.My.MySettings.Default.SuboryAdresar, "8", "2", Path.GetFileName(subor))
+            Assert.Equal("náplň práce", File.ReadAllText(ulozeny))
+
+            post.btnZmazatSub.PerformClick()
+            Assert.False(File.Exists(ulozeny))
+            Assert.Equal(0, CInt(db.Hodnota("SELECT COUNT(*) FROM T_Subory WHERE KodPracPoz = 2")))
+            Assert.Equal(0, post.SQLDataDS.V_Subory.Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Start_NeznamyUcet_ProgramSaUkonci()
+        Using db As New Databaza(), dialogy As New Dialogy()
+            db.Hodnota("UPDATE T_Uzivatelia SET Aktiv = 0 WHERE Login = 'root'")
+            Dim hlavne = db.Prihlas()
+            Assert.Single(dialogy.Hlasenia, Function(h) h.StartsWith("Prihlásenie: Používateľ " & Environment.UserName))
+            Assert.False(hlavne.Visible)
+        End Using
+    End Sub
+
+End Class
