@@ -140,8 +140,4 @@ INSERT INTO T_Zmluvy (CisloZmluvy, SlangNazov, NazovStavba, AdresaStavby, Objedn
      N'36123456', N'2021234567', N'SK2021234567', N'Hlavná 45', N'811 01', N'Bratislava', N'obchod@example.sk', N'+421 2 4455 6677', 1250000.00, 0),
     (N'ZML-2024-003', N'MŠ Dubová', N'Rekonštrukcia materskej školy', N'Školská 3, 900 90 Dubová', N'Obec Dubová',
      N'00304654', N'2021001122', NULL, N'Dubová 1', N'900 90', N'Dubová', N'starosta@example.sk', N'+421 33 640 1122', 420000.50, 0);
-INSERT INTO T_Subory (KodModul, KodPracPoz, KodZmluvy, KodTypSubor, Popis, Cesta, NazovSuboru, Vyt, DatVyt) VALUES
-    (8, 1, NULL, 1, N'Opis pracovného miesta', N'PP\1', N'opis_riaditel.docx', 1, '2024-02-01T10:00:00'),
-    (8, 2, NULL, 1, N'Náplň práce', N'PP\2', N'napln_vyroba.docx', 2, '2024-02-02T11:30:00'),
-    (1, NULL, 2, 2, N'Pôdorys haly', N'ZML\2', N'podorys.pdf', 3, '2024-02-05T14:00:00');
 GO

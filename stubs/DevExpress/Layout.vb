@@ -81,6 +81,7 @@ Namespace DevExpress.XtraLayout
         Private _busy As Boolean
         Private ReadOnly _labels As New Dictionary(Of LayoutControlItem, Label)
         Private ReadOnly _frames As New List(Of (Group As LayoutControlGroup, Bounds As Rectangle))
+        Private ReadOnly _parent As New Dictionary(Of BaseLayoutItem, LayoutControlGroup)
 
         Public ReadOnly Property OptionsCustomizationForm As New OptionsCustomizationForm
 
@@ -123,7 +124,7 @@ Namespace DevExpress.XtraLayout
                 If it.Visibility = Utils.LayoutVisibility.Never AndAlso TypeOf it Is LayoutControlGroup Then Continue For
                 Dim r = New Rectangle(inner.X + it.Location.X, inner.Y + it.Location.Y, it.Size.Width, it.Size.Height)
                 Dim sub_ = TryCast(it, LayoutControlGroup)
-                If sub_ IsNot Nothing Then Collect(sub_, r, False, all) Else all.Add((it, r))
+                If sub_ IsNot Nothing Then Collect(sub_, r, False, all) Else all.Add((it, r)) : _parent(it) = g
             Next
         End Sub
 
@@ -141,11 +142,18 @@ Namespace DevExpress.XtraLayout
             Return at
         End Function
 
+        ' Labels of one group share the width of the widest (at least TextSize), so the controls line up.
+        Private Function LabelWidth(g As LayoutControlGroup) As Integer
+            Return g.Items.OfType(Of LayoutControlItem).Where(Function(i) i.TextVisible AndAlso Not String.IsNullOrEmpty(i.Text) AndAlso i.Visibility <> Utils.LayoutVisibility.Never) _
+                .Select(Function(i) Math.Max(i.TextSize.Width, TextRenderer.MeasureText(i.Text, Font).Width)).DefaultIfEmpty(0).Max()
+        End Function
+
         Private Sub Arrange()
             If _init OrElse _busy OrElse _root Is Nothing Then Return
             _busy = True
             SuspendLayout()
             Try
+                _parent.Clear()
                 Dim all As New List(Of (Item As BaseLayoutItem, Bounds As Rectangle))
                 Collect(_root, New Rectangle(Point.Empty, _root.Size), True, all)
                 Dim leaves = all.Where(Function(x) Not TypeOf x.Item Is LayoutControlGroup).ToList()
@@ -182,13 +190,15 @@ Namespace DevExpress.XtraLayout
                             Controls.Add(lbl)
                         End If
                         lbl.Text = item.Text
-                        Dim w = If(item.TextSize.Width > 0, item.TextSize.Width, TextRenderer.MeasureText(item.Text, Font).Width)
+                        Dim w = LabelWidth(_parent(item))
                         lbl.Bounds = New Rectangle(r.X, r.Y, w, Math.Min(r.Height, 20))
                         lbl.Visible = True
                         r = New Rectangle(r.X + w + LabelGap, r.Y, Math.Max(0, r.Width - w - LabelGap), r.Height)
                     ElseIf lbl IsNot Nothing Then
                         lbl.Visible = False
                     End If
+                    ' A label gets at least one line of text, or it shows nothing.
+                    If TypeOf ctl Is Label Then r.Height = Math.Max(r.Height, ctl.PreferredSize.Height)
                     ctl.Bounds = r
                     ctl.Visible = shown
                 Next

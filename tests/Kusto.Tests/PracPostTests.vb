@@ -18,7 +18,10 @@ Public Class PracPostTests
             Assert.False(post.IsDisposed)
             Assert.Equal(0, CInt(db.Hodnota("SELECT COUNT(*) FROM T_PracPosty WHERE Vyt IS NOT NULL AND PracPost = ''")))
 
-            post.PracPostTextEdit.EditValue = "Skladník"
+            ' Ako používateľ: napíše názov a klikne na OK, čím editor stratí fokus.
+            post.PracPostTextEdit.Focus()
+            post.PracPostTextEdit.Text = "Skladník"
+            post.BTOk.Focus()
             post.BTOk.PerformClick()
             Assert.True(post.IsDisposed)
             Dim kod = CInt(db.Hodnota("SELECT KodPracPost FROM T_PracPosty WHERE PracPost = 'Skladník'"))
@@ -36,6 +39,7 @@ Public Class PracPostTests
             Dim kodUziv = CInt(db.Hodnota("SELECT MIN(KodUziv) FROM T_Uzivatelia WHERE Aktiv = 1 AND KodUziv NOT IN (SELECT KodUziv FROM T_Uzivatel_PracPosty WHERE KodPracPoz = 1)"))
             Dim post = New F_PracPost() With {.KodPracPost = 1}
             post.Show()
+            post.XtraTabControl1.SelectedTabPage = post.tabPracovnici
             For i = 1 To 2
                 dialogy.Ked(Of F_Uzivatelia)(Sub(okno)
                                                  Dim zoznam = okno.Controls.OfType(Of DataGridView)().Single()
@@ -59,6 +63,7 @@ Public Class PracPostTests
             File.WriteAllText(subor, "náplň práce")
             Dim post = New F_PracPost() With {.KodPracPost = 2}
             post.Show()
+            post.XtraTabControl1.SelectedTabPage = post.tabSubory
             Dim pustenie = New DragEventArgs(New DataObject(DataFormats.FileDrop, {subor}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
             GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(post.grSubory, {pustenie})
 
