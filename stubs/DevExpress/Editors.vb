@@ -124,6 +124,7 @@ Namespace DevExpress.XtraEditors
         Private _value As Object
         Private _shown As String = ""
         Private _setting As Boolean
+        Private _modified As Boolean
 
         Public ReadOnly Property Properties As New RepositoryItemTextEdit
         Public Property StyleController As Object
@@ -158,7 +159,17 @@ Namespace DevExpress.XtraEditors
 
         Protected Overrides Sub OnTextChanged(e As EventArgs)
             MyBase.OnTextChanged(e)
-            If Not _setting Then RaiseEvent EditValueChanged(Me, e)
+            If _setting Then Return
+            _modified = True
+            RaiseEvent EditValueChanged(Me, e)
+        End Sub
+
+        ' Mono's Binding writes every bound value back when the control validates, unchanged ones too,
+        ' and the DataRow then counts as edited; as under .NET, only a value the user changed goes back.
+        Protected Overrides Sub OnValidating(e As System.ComponentModel.CancelEventArgs)
+            If Not _modified Then Return
+            _modified = False
+            MyBase.OnValidating(e)
         End Sub
 
         Private Sub PropertiesChanged() Implements IEditHost.PropertiesChanged
@@ -259,6 +270,7 @@ Namespace DevExpress.XtraEditors
         Private _value As Object
         Private _list As IBindingList
         Private _filling As Boolean
+        Private _modified As Boolean
 
         Public ReadOnly Property Properties As New RepositoryItemLookUpEdit
         Public Property StyleController As Object
@@ -351,7 +363,16 @@ Namespace DevExpress.XtraEditors
             Dim v = If(SelectedIndex < 0, Nothing, DirectCast(SelectedItem, Entry).Value)
             If Same(v, _value) Then Return
             _value = v
+            _modified = True
             RaiseEvent EditValueChanged(Me, EventArgs.Empty)
+        End Sub
+
+        ' Mono's Binding writes every bound value back when the control validates, unchanged ones too,
+        ' and the DataRow then counts as edited; as under .NET, only a value the user changed goes back.
+        Protected Overrides Sub OnValidating(e As System.ComponentModel.CancelEventArgs)
+            If Not _modified Then Return
+            _modified = False
+            MyBase.OnValidating(e)
         End Sub
 
         ''' <summary>Delete or Ctrl+0 clears the value unless AllowNullInput is False.</summary>
@@ -360,6 +381,7 @@ Namespace DevExpress.XtraEditors
             If (e.KeyCode = Keys.Delete OrElse (e.Control AndAlso e.KeyCode = Keys.D0)) AndAlso
                Properties.AllowNullInput <> DefaultBoolean.False AndAlso Not Properties.ReadOnly Then
                 EditValue = Nothing
+                _modified = True
                 e.Handled = True
             End If
         End Sub

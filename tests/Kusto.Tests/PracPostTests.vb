@@ -33,6 +33,33 @@ Public Class PracPostTests
     End Sub
 
     <Fact>
+    Public Sub ExistujuciPost_UpravaUlozenaBezOtazky_StornoSaPyta()
+        Using db As New Databaza(), dialogy As New Dialogy(DialogResult.No)
+            db.Prihlas()
+            Dim post = New F_PracPost() With {.KodPracPost = 2}
+            post.Show()
+            Assert.Equal("Vedúci výroby", post.PracPostTextEdit.Text)
+            Assert.Equal("Riaditeľ spoločnosti", post.NadrPostLookUpEdit.Text)
+            post.PracPostTextEdit.Focus()
+            post.PracPostTextEdit.Text = "Vedúci výroby a údržby"
+            post.BTOk.Focus()
+            post.BTOk.PerformClick()
+            Assert.Empty(dialogy.Hlasenia)
+            Assert.True(post.IsDisposed)
+            Assert.Equal("Vedúci výroby a údržby", db.Hodnota("SELECT PracPost FROM T_PracPosty WHERE KodPracPost = 2"))
+
+            post = New F_PracPost() With {.KodPracPost = 2}
+            post.Show()
+            post.UcelTextEdit.Focus()
+            post.UcelTextEdit.Text = "Neuložené"
+            post.btStorno.Focus()
+            post.btStorno.PerformClick()
+            Assert.Equal({"Upozornenie: Došlo k zmenám, zmenené údaje budú stratené. Pokračovať?"}, dialogy.Hlasenia)
+            Assert.False(post.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PriradenieUzivatela_DruhykratOdmietnute()
         Using db As New Databaza(), dialogy As New Dialogy()
             db.Prihlas()
