@@ -83,6 +83,17 @@ Public Class PracPostTests
     End Sub
 
     <Fact>
+    Public Sub Pracovnici_IbaPlatneAPocetVZalozke()
+        Using db As New Databaza()
+            db.Prihlas()
+            Dim post = New F_PracPost() With {.KodPracPost = 4}
+            post.Show()
+            Assert.Equal({"Ján Novák"}, post.SQLDataDS.V_Uzivatelia.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Meno"))))
+            Assert.Equal("Pracovníci (1/2)", post.tabPracovnici.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SuborPretiahnuty_UlozenyAZmazany()
         Using db As New Databaza(), dialogy As New Dialogy(DialogResult.Yes)
             db.Prihlas()
