@@ -16,17 +16,12 @@ Namespace Microsoft.Office.Interop.Outlook
     End Enum
 
     Public Enum OlBodyFormat
-        olFormatUnspecified = 0
         olFormatPlain = 1
         olFormatHTML = 2
-        olFormatRichText = 3
     End Enum
 
     Public Enum OlAttachmentType
         olByValue = 1
-        olByReference = 4
-        olEmbeddeditem = 5
-        olOLE = 6
     End Enum
 
     Public Interface Application
@@ -54,12 +49,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Sub Add(Source As String, Optional Type As OlAttachmentType = OlAttachmentType.olByValue)
             Subory.Add(New KeyValuePair(Of String, Byte())(Path.GetFileName(Source), File.ReadAllBytes(Source)))
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Subory.Count
-            End Get
-        End Property
     End Class
 
     Public Class MailItem
@@ -85,7 +74,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         ''' <summary>Opens the window "OutlookMailItem"; its button "Odoslat" sends. Fields may be edited.</summary>
-        Public Sub Display(Optional Modal As Boolean = False)
+        Public Sub Display()
             Dim okno As New Form With {.Name = "OutlookMailItem", .Text = If(String.IsNullOrEmpty(Subject), "(bez predmetu)", Subject) & " – Správa", .Size = New Size(640, 480), .StartPosition = FormStartPosition.CenterScreen}
             Dim mriezka As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .Padding = New Padding(8)}
             mriezka.ColumnStyles.Add(New ColumnStyle(SizeType.Absolute, 100))
@@ -125,12 +114,7 @@ Namespace Microsoft.Office.Interop.Outlook
                                           End Try
                                           okno.Close()
                                       End Sub
-            If Modal Then
-                okno.ShowDialog()
-                okno.Dispose()
-            Else
-                okno.Show()
-            End If
+            okno.Show()
         End Sub
 
         ''' <summary>Writes the mail as MIME multipart/mixed, UTF-8 body, base64 attachments; returns the path.</summary>

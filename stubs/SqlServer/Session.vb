@@ -204,7 +204,6 @@ Class Session
         If TypeOf v Is DateTime Then Return CDate(v).ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture)
         If TypeOf v Is Boolean Then Return If(CBool(v), 1L, 0L)
         If TypeOf v Is Decimal OrElse TypeOf v Is Single Then Return Convert.ToDouble(v)
-        If TypeOf v Is Guid Then Return v.ToString()
         Return v
     End Function
 
@@ -212,7 +211,7 @@ Class Session
     Shared Function ReadValue(r As BinaryReader) As Object
         Dim t = r.ReadByte(), n As Integer, b As Byte()
         Select Case t
-            Case &H26, &H68, &H6D, &H6F, &H24, &H6E ' INTN BITN FLTN DATETIMN GUID MONEYN
+            Case &H26, &H68, &H6D, &H6F ' INTN BITN FLTN DATETIMN
                 r.ReadByte() : n = r.ReadByte()
                 If n = 0 Then Return DBNull.Value
                 b = r.ReadBytes(n)
@@ -220,8 +219,6 @@ Class Session
                     Case &H26 : Return If(n = 1, CLng(b(0)), If(n = 2, BitConverter.ToInt16(b, 0), If(n = 4, BitConverter.ToInt32(b, 0), BitConverter.ToInt64(b, 0))))
                     Case &H68 : Return b(0) <> 0
                     Case &H6D : Return If(n = 4, CDbl(BitConverter.ToSingle(b, 0)), BitConverter.ToDouble(b, 0))
-                    Case &H24 : Return New Guid(b)
-                    Case &H6E : Return If(n = 4, BitConverter.ToInt32(b, 0), (CLng(BitConverter.ToInt32(b, 0)) << 32) Or BitConverter.ToUInt32(b, 4)) / 10000D
                 End Select
                 If n = 4 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b, 0)).AddMinutes(BitConverter.ToUInt16(b, 2))
                 Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b, 0)).AddTicks(CLng(Math.Round(BitConverter.ToUInt32(b, 4) * 10000000.0 / 300)))
@@ -234,15 +231,15 @@ Class Session
                 b = New Byte(15) {}
                 r.ReadBytes(n - 1).CopyTo(b, 0)
                 Return New Decimal(BitConverter.ToInt32(b, 0), BitConverter.ToInt32(b, 4), BitConverter.ToInt32(b, 8), sign = 0, scale)
-            Case &H2A, &H28 ' DATETIME2N DATEN
-                Dim scale = If(t = &H2A, r.ReadByte(), 0)
+            Case &H2A ' DATETIME2N
+                Dim scale = r.ReadByte()
                 n = r.ReadByte()
                 If n = 0 Then Return DBNull.Value
                 b = r.ReadBytes(n)
                 Dim ticks = 0L
                 For i = n - 4 To 0 Step -1 : ticks = ticks * 256 + b(i) : Next
                 Return New DateTime(0).AddDays(b(n - 3) + b(n - 2) * 256 + b(n - 1) * 65536).AddTicks(ticks * CLng(10 ^ (7 - scale)))
-            Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD ' NVARCHAR NCHAR VARCHAR CHAR VARBINARY BINARY
+            Case &HE7, &HEF, &HA5, &HAD ' NVARCHAR NCHAR VARBINARY BINARY
                 Dim max = r.ReadUInt16()
                 If t <> &HA5 AndAlso t <> &HAD Then r.ReadBytes(5)
                 If max = &HFFFF Then
@@ -260,7 +257,7 @@ Class Session
                     b = r.ReadBytes(n)
                 End If
                 If t = &HA5 OrElse t = &HAD Then Return b
-                Return If(t = &HE7 OrElse t = &HEF, Encoding.Unicode, Encoding.GetEncoding(1252)).GetString(b)
+                Return Encoding.Unicode.GetString(b)
         End Select
         Throw New NotSupportedException("unsupported TDS parameter type 0x" & t.ToString("X2"))
     End Function
@@ -292,8 +289,6 @@ Class Session
     Sub Statement(st As String, prms As List(Of SqliteParameter), tok As Integer, more As Integer)
         Dim verb = Regex.Match(st, "^\s*(\w+)").Groups(1).Value.ToUpper()
         If verb = "SET" Then Done(tok, more, 0, 0) : Return
-        Dim top = Regex.Match(st, "^(\s*SELECT\s+)TOP\s*\(?\s*(\d+)\s*\)?", Opt)
-        If top.Success Then st = top.Groups(1).Value & st.Substring(top.Length) & " LIMIT " & top.Groups(2).Value
         Using cmd = db.CreateCommand()
             cmd.CommandText = st
             cmd.CommandTimeout = 30
@@ -361,11 +356,11 @@ Class Session
             c.Kind = "int"
         ElseIf d = "bit" Then
             c.Kind = "bit"
-        ElseIf Regex.IsMatch(d, "dec|numeric|money") Then
-            c.Kind = "dec" : c.P = If(m.Success, CInt(m.Groups(1).Value), 19) : c.S = If(m.Groups(2).Success, CInt(m.Groups(2).Value), If(d.Contains("money"), 4, 0))
+        ElseIf Regex.IsMatch(d, "dec|numeric") Then
+            c.Kind = "dec" : c.P = If(m.Success, CInt(m.Groups(1).Value), 19) : c.S = If(m.Groups(2).Success, CInt(m.Groups(2).Value), 0)
         ElseIf Regex.IsMatch(d, "float|real|double") Then
             c.Kind = "float"
-        ElseIf Regex.IsMatch(d, "rowversion|timestamp") Then
+        ElseIf d = "rowversion" Then
             c.Kind = "ts"
         ElseIf Regex.IsMatch(d, "date|time") Then
             c.Kind = "date"
@@ -438,8 +433,6 @@ Class Session
             Dim t = m.Groups(1).Value
             If Regex.IsMatch(sql, "\bdbo\.\[?" & Regex.Escape(t) & "\b", Opt) Then t = "dbo." & t
             num = 208 : msg = "Invalid object name '" & t & "'."
-        ElseIf Regex.IsMatch(msg, "no such column: ") Then
-            num = 207 : msg = "Invalid column name '" & Regex.Match(msg, "no such column: (\S+)").Groups(1).Value & "'."
         End If
         Err(num, msg)
     End Sub
