@@ -11,12 +11,13 @@ Public Class PracPostTests
             posty.Show()
             Najdi(Of Button)(posty, "Nový").PerformClick()
             Dim post = OtvoreneOkno(Of F_PracPost)()
+            Dim pocet = db.Hodnota("SELECT COUNT(*) FROM T_PracPosty")
 
             post.BTOk.PerformClick()
             Assert.Contains("Chyba: Chyby zadania, doplnte povinné údaje.", dialogy.Hlasenia)
             Assert.Equal("Zadajte.", post.DxErrorProvider1.GetError(post.PracPostTextEdit))
             Assert.False(post.IsDisposed)
-            Assert.Equal(0, CInt(db.Hodnota("SELECT COUNT(*) FROM T_PracPosty WHERE Vyt IS NOT NULL AND PracPost = ''")))
+            Assert.Equal(pocet, db.Hodnota("SELECT COUNT(*) FROM T_PracPosty"))
 
             ' Ako používateľ: napíše názov a klikne na OK, čím editor stratí fokus.
             post.PracPostTextEdit.Focus()
@@ -60,6 +61,40 @@ Public Class PracPostTests
     End Sub
 
     <Fact>
+    Public Sub NovyPostZoStruktury_OddelenieADiviziaVybranehoPostu()
+        Using db As New Databaza()
+            db.Prihlas()
+            Dim struktura = New F_OrgStrukt()
+            struktura.Show()
+            Dim strom = struktura.Controls.OfType(Of TreeView)().Single()
+            struktura.ObnovitPracPosty(5)
+            Assert.Equal("Obchodník", strom.SelectedNode.Text)
+            Najdi(Of Button)(struktura, "Nový post").PerformClick()
+            Dim post = OtvoreneOkno(Of F_PracPost)()
+            Assert.Equal("Obchod", post.KodOddLookUpEdit.Text)
+            Assert.Equal("Pozemné stavby", post.KodDivLookUpEdit.Text)
+
+            post.PracPostTextEdit.Focus()
+            post.PracPostTextEdit.Text = "Referent"
+            post.BTOk.Focus()
+            post.BTOk.PerformClick()
+            Assert.True(post.IsDisposed)
+            Assert.Equal(1, CInt(db.Hodnota("SELECT COUNT(*) FROM T_PracPosty WHERE PracPost = 'Referent' AND KodOdd = 3 AND KodDiv = 1")))
+            Assert.Equal("Referent", strom.SelectedNode.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PodriadenePosty_PostySNadriadenymTymtoPostom()
+        Using db As New Databaza()
+            db.Prihlas()
+            Dim post = New F_PracPost() With {.KodPracPost = 1}
+            post.Show()
+            Assert.Equal({"Projektant", "Vedúci obchodu", "Vedúci výroby"}, post.SQLDataDS.V_PracPosty.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("PracPost"))).OrderBy(Function(x) x))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PriradenieUzivatela_DruhykratOdmietnute()
         Using db As New Databaza(), dialogy As New Dialogy()
             db.Prihlas()
@@ -90,6 +125,26 @@ Public Class PracPostTests
             post.Show()
             Assert.Equal({"Ján Novák"}, post.SQLDataDS.V_Uzivatelia.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Meno"))))
             Assert.Equal("Pracovníci (1/2)", post.tabPracovnici.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VymazaniePracovnika_NieHoNecha_AnoHoOdoberie()
+        Using db As New Databaza(), dialogy As New Dialogy(DialogResult.No, DialogResult.Yes)
+            db.Prihlas()
+            Dim post = New F_PracPost() With {.KodPracPost = 4}
+            post.Show()
+            post.XtraTabControl1.SelectedTabPage = post.tabPracovnici
+            Dim priradeny = "SELECT COUNT(*) FROM T_Uzivatel_PracPosty WHERE KodPracPoz = 4 AND KodUziv = 2"
+            post.btnZmazPrac.PerformClick()
+            Assert.Equal(1, CInt(db.Hodnota(priradeny)))
+            Assert.Equal("Pracovníci (1/2)", post.tabPracovnici.Text)
+
+            post.btnZmazPrac.PerformClick()
+            Assert.Equal({"Upozornenie: Zmazať záznam?", "Upozornenie: Zmazať záznam?"}, dialogy.Hlasenia)
+            Assert.Equal(0, CInt(db.Hodnota(priradeny)))
+            Assert.Empty(post.SQLDataDS.V_Uzivatelia.Rows)
+            Assert.Equal("Pracovníci (0/1)", post.tabPracovnici.Text)
         End Using
     End Sub
 

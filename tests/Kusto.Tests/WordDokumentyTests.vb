@@ -63,10 +63,10 @@ Public Class WordDokumentyTests
 
     <Fact>
     Public Sub VypocitajPlatby_PodlaRezimu()
-        Dim values As New Dictionary(Of String, String) From {{"CenaSDPH", "1000,01"}, {"CenaBezDPH", "800"}}
+        Dim values As New Dictionary(Of String, String) From {{"CenaSDPH", "1000,06"}, {"CenaBezDPH", "800"}}
         WordDokumentGenerator.VypocitajPlatby(Sablona("consumer"), values)
-        Assert.Equal("750,01", values("PrvaPlatba"))
-        Assert.Equal("250,00", values("Doplatok"))
+        Assert.Equal("750,05", values("PrvaPlatba"))
+        Assert.Equal("250,01", values("Doplatok"))
 
         WordDokumentGenerator.VypocitajPlatby(Sablona("company"), values)
         Assert.Equal("800,00", values("PrvaPlatba"))
