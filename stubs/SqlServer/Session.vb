@@ -203,7 +203,7 @@ Class Session
     Shared Function ToDb(v As Object) As Object
         If TypeOf v Is DateTime Then Return CDate(v).ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture)
         If TypeOf v Is Boolean Then Return If(CBool(v), 1L, 0L)
-        If TypeOf v Is Decimal OrElse TypeOf v Is Single Then Return Convert.ToDouble(v)
+        If TypeOf v Is Decimal Then Return Convert.ToDouble(v)
         Return v
     End Function
 
@@ -216,11 +216,10 @@ Class Session
                 If n = 0 Then Return DBNull.Value
                 b = r.ReadBytes(n)
                 Select Case t
-                    Case &H26 : Return If(n = 1, CLng(b(0)), If(n = 2, BitConverter.ToInt16(b, 0), If(n = 4, BitConverter.ToInt32(b, 0), BitConverter.ToInt64(b, 0))))
+                    Case &H26 : Return If(n = 4, BitConverter.ToInt32(b, 0), BitConverter.ToInt64(b, 0))
                     Case &H68 : Return b(0) <> 0
-                    Case &H6D : Return If(n = 4, CDbl(BitConverter.ToSingle(b, 0)), BitConverter.ToDouble(b, 0))
+                    Case &H6D : Return BitConverter.ToDouble(b, 0)
                 End Select
-                If n = 4 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b, 0)).AddMinutes(BitConverter.ToUInt16(b, 2))
                 Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b, 0)).AddTicks(CLng(Math.Round(BitConverter.ToUInt32(b, 4) * 10000000.0 / 300)))
             Case &H6A, &H6C ' DECIMALN NUMERICN
                 r.ReadByte() : r.ReadByte()
@@ -288,7 +287,6 @@ Class Session
 
     Sub Statement(st As String, prms As List(Of SqliteParameter), tok As Integer, more As Integer)
         Dim verb = Regex.Match(st, "^\s*(\w+)").Groups(1).Value.ToUpper()
-        If verb = "SET" Then Done(tok, more, 0, 0) : Return
         Using cmd = db.CreateCommand()
             cmd.CommandText = st
             cmd.CommandTimeout = 30
@@ -328,7 +326,6 @@ Class Session
                         Case "date" : WB(&H6F) : WB(8)
                         Case "dec" : WB(&H6A) : WB(DecLen(cols(c).P)) : WB(cols(c).P) : WB(cols(c).S)
                         Case "ts" : WB(&HAD) : WU(8)
-                        Case "bin" : WB(&HA5) : WU(&HFFFF)
                         Case Else : WB(&HE7) : WU(&HFFFF) : w.Write(Collation)
                     End Select
                     BVar(name)
@@ -356,16 +353,14 @@ Class Session
             c.Kind = "int"
         ElseIf d = "bit" Then
             c.Kind = "bit"
-        ElseIf Regex.IsMatch(d, "dec|numeric") Then
+        ElseIf d.StartsWith("decimal") Then
             c.Kind = "dec" : c.P = If(m.Success, CInt(m.Groups(1).Value), 19) : c.S = If(m.Groups(2).Success, CInt(m.Groups(2).Value), 0)
-        ElseIf Regex.IsMatch(d, "float|real|double") Then
+        ElseIf Regex.IsMatch(d, "float|real") Then
             c.Kind = "float"
         ElseIf d = "rowversion" Then
             c.Kind = "ts"
         ElseIf Regex.IsMatch(d, "date|time") Then
             c.Kind = "date"
-        ElseIf Regex.IsMatch(d, "bin|blob|image") Then
-            c.Kind = "bin"
         ElseIf d = "" AndAlso vals.Count > 0 Then
             Dim f = vals(0)
             Select Case True
@@ -374,7 +369,6 @@ Class Session
                 Case TypeOf f Is Double : c.Kind = "float"
                 Case TypeOf f Is Boolean : c.Kind = "bit"
                 Case TypeOf f Is DateTime : c.Kind = "date"
-                Case TypeOf f Is Byte() : c.Kind = "bin"
                 Case TypeOf f Is Decimal
                     c.Kind = "dec" : c.P = 38 : c.S = (Decimal.GetBits(f)(3) >> 16) And 255
                 Case TypeOf f Is String AndAlso vals.All(Function(x) DateRx.IsMatch(x.ToString()))
@@ -388,7 +382,7 @@ Class Session
         If v Is Nothing OrElse IsDBNull(v) Then
             If c.Kind = "ts" Then
                 WU(&HFFFF)
-            ElseIf c.Kind = "str" OrElse c.Kind = "bin" Then
+            ElseIf c.Kind = "str" Then
                 w.Write(ULong.MaxValue)
             Else
                 WB(0)
@@ -417,7 +411,7 @@ Class Session
                 ReDim Preserve b(7)
                 WU(8) : w.Write(b)
             Case Else
-                Dim b = If(c.Kind = "bin", CType(v, Byte()), Encoding.Unicode.GetBytes(Convert.ToString(v, CultureInfo.InvariantCulture)))
+                Dim b = Encoding.Unicode.GetBytes(Convert.ToString(v, CultureInfo.InvariantCulture))
                 w.Write(CULng(b.Length))
                 If b.Length > 0 Then w.Write(b.Length) : w.Write(b)
                 w.Write(0)

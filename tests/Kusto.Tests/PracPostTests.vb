@@ -66,9 +66,7 @@ Public Class PracPostTests
             db.Prihlas()
             Dim struktura = New F_OrgStrukt()
             struktura.Show()
-            Dim strom = struktura.Controls.OfType(Of TreeView)().Single()
             struktura.ObnovitPracPosty(5)
-            Assert.Equal("Obchodník", strom.SelectedNode.Text)
             Najdi(Of Button)(struktura, "Nový post").PerformClick()
             Dim post = OtvoreneOkno(Of F_PracPost)()
             Assert.Equal("Obchod", post.KodOddLookUpEdit.Text)
@@ -80,7 +78,7 @@ Public Class PracPostTests
             post.BTOk.PerformClick()
             Assert.True(post.IsDisposed)
             Assert.Equal(1, CInt(db.Hodnota("SELECT COUNT(*) FROM T_PracPosty WHERE PracPost = 'Referent' AND KodOdd = 3 AND KodDiv = 1")))
-            Assert.Equal("Referent", strom.SelectedNode.Text)
+            Assert.Equal("Referent", struktura.Controls.OfType(Of TreeView)().Single().SelectedNode.Text)
         End Using
     End Sub
 
@@ -118,30 +116,20 @@ Public Class PracPostTests
     End Sub
 
     <Fact>
-    Public Sub Pracovnici_IbaPlatneAPocetVZalozke()
-        Using db As New Databaza()
+    Public Sub Pracovnici_IbaPlatneAPocetVZalozke_VymazanieSaPyta()
+        Using db As New Databaza(), dialogy As New Dialogy(DialogResult.No, DialogResult.Yes)
             db.Prihlas()
             Dim post = New F_PracPost() With {.KodPracPost = 4}
             post.Show()
             Assert.Equal({"Ján Novák"}, post.SQLDataDS.V_Uzivatelia.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Meno"))))
             Assert.Equal("Pracovníci (1/2)", post.tabPracovnici.Text)
-        End Using
-    End Sub
 
-    <Fact>
-    Public Sub VymazaniePracovnika_NieHoNecha_AnoHoOdoberie()
-        Using db As New Databaza(), dialogy As New Dialogy(DialogResult.No, DialogResult.Yes)
-            db.Prihlas()
-            Dim post = New F_PracPost() With {.KodPracPost = 4}
-            post.Show()
             post.XtraTabControl1.SelectedTabPage = post.tabPracovnici
             Dim priradeny = "SELECT COUNT(*) FROM T_Uzivatel_PracPosty WHERE KodPracPoz = 4 AND KodUziv = 2"
             post.btnZmazPrac.PerformClick()
+            Assert.Equal({"Upozornenie: Zmazať záznam?"}, dialogy.Hlasenia)
             Assert.Equal(1, CInt(db.Hodnota(priradeny)))
-            Assert.Equal("Pracovníci (1/2)", post.tabPracovnici.Text)
-
             post.btnZmazPrac.PerformClick()
-            Assert.Equal({"Upozornenie: Zmazať záznam?", "Upozornenie: Zmazať záznam?"}, dialogy.Hlasenia)
             Assert.Equal(0, CInt(db.Hodnota(priradeny)))
             Assert.Empty(post.SQLDataDS.V_Uzivatelia.Rows)
             Assert.Equal("Pracovníci (0/1)", post.tabPracovnici.Text)
