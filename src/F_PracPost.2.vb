@@ -166,6 +166,10 @@ Partial Public Class F_PracPost
       End Try
    End Sub
 
+   Private Sub eIbaPlatne_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles eIbaPlatne.CheckedChanged
+      LoadPrac()
+   End Sub
+
 
    ''' <summary>
    ''' Počet pracovníkov postu a z nich platných do záložky Pracovníci, napr. "Pracovníci (3/5)".

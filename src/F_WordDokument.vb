@@ -96,11 +96,12 @@ Partial Public Class F_WordDokument
         potvrdene.Checked = False
         Dim upozorneniá = vzor.Upozornenie
         Dim typ = WordDokumentGenerator.Hodnota(_row, "OdbSukrOsoba")
-        ' The mismatch warning appears only when the contract value parses as a Boolean; other
-        ' text adds no warning.
+        ' The mismatch warning appears only when the contract value parses as a Boolean and the
+        ' template is for the other customer type; other text and a template for any customer add
+        ' no warning.
         If typ <> "" Then
             Dim consumer As Boolean
-            If Boolean.TryParse(typ, consumer) AndAlso consumer <> (vzor.TypZakaznika = "consumer") Then upozorneniá &= Environment.NewLine & "Typ zákazníka v zmluve sa líši od vybraného vzoru. Overte výber."
+            If Boolean.TryParse(typ, consumer) AndAlso vzor.TypZakaznika = If(consumer, "company", "consumer") Then upozorneniá &= Environment.NewLine & "Typ zákazníka v zmluve sa líši od vybraného vzoru. Overte výber."
         End If
         upozornenie.Text = "Prázdne nepovinné údaje zostanú prázdne. Dátum podpisu/odovzdania a cenu s DPH zadajte podľa zákazky. Pevné obchodné podmienky sa preberajú z pôvodného vzoru." & Environment.NewLine & upozorneniá
         ' Instalments are computed before the rows are built, so the read-only payment rows show

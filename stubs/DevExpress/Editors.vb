@@ -103,6 +103,7 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Protected Overrides Sub OnCheckedChanged(e As EventArgs)
+            If Properties.Loading Then Return
             MyBase.OnCheckedChanged(e)
             RaiseEvent EditValueChanged(Me, e)
         End Sub

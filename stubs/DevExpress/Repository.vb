@@ -99,10 +99,15 @@ Namespace DevExpress.XtraEditors.Repository
             Owner?.PropertiesChanged()
         End Sub
 
+        ''' <summary>True between BeginInit and EndInit: the designer is setting the editor up, so it raises no change events.</summary>
+        Friend Property Loading As Boolean
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            Loading = True
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
+            Loading = False
             OnChanged()
         End Sub
     End Class

@@ -133,6 +133,10 @@ Public Class PracPostTests
             Assert.Equal(0, CInt(db.Hodnota(priradeny)))
             Assert.Empty(post.SQLDataDS.V_Uzivatelia.Rows)
             Assert.Equal("Pracovníci (0/1)", post.tabPracovnici.Text)
+
+            ' Bez "Iba platné" zoznam ukáže aj neplatného pracovníka.
+            post.eIbaPlatne.Checked = False
+            Assert.Equal({"Peter Horváth"}, post.SQLDataDS.V_Uzivatelia.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Meno"))))
         End Using
     End Sub
 

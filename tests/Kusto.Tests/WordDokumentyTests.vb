@@ -137,6 +137,13 @@ Public Class WordDokumentyTests
             Assert.Equal(3, vyber.Items.Count)
             Assert.Equal(vyber.Items(0).ToString(), CType(vyber.SelectedItem, WordSablona).Nazov)
             Assert.Equal(CType(vyber.SelectedItem, WordSablona).Polia.Count, polia.Rows.Count)
+
+            ' Zmluva spotrebiteľa: upozorní len vzor pre firmu, nie protokol pre každého zákazníka.
+            Dim upozornenie = okno.Controls(0).Controls.OfType(Of Label)().Last()
+            vyber.SelectedIndex = vyber.Items.Cast(Of WordSablona)().ToList().FindIndex(Function(s) s.TypZakaznika = "company")
+            Assert.Contains("líši", upozornenie.Text)
+            vyber.SelectedIndex = vyber.Items.Cast(Of WordSablona)().ToList().FindIndex(Function(s) s.Platby = "none")
+            Assert.DoesNotContain("líši", upozornenie.Text)
         End Using
     End Sub
 
