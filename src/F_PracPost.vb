@@ -195,11 +195,11 @@ Partial Public Class F_PracPost
    End Sub
 
    Public Sub ObnovitPrac(ByVal kodUziv As Object)
-      Dim ids As Integer = gwUziv.FocusedRowHandle
+      Dim handle As Integer = gwUziv.FocusedRowHandle
       LoadPrac()
       LoadStatistiky()
       If M_Rozne.prazdna(kodUziv) Then
-         gwUziv.FocusedRowHandle = ids
+         gwUziv.FocusedRowHandle = handle
       Else
          gwUziv.FocusedRowHandle = gwUziv.LocateByValue("KodUziv", kodUziv)
       End If
@@ -318,7 +318,7 @@ Partial Public Class F_PracPost
    End Function
 
 
-   Private Sub F_firma_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+   Private Sub F_PracPost_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
       Try
          ' EndEdit first so edits still pending in the binding source count in HasChanges.
          Me.TPracPostyBindingSource.EndEdit()
@@ -365,9 +365,9 @@ Partial Public Class F_PracPost
    Public Sub ObnovitSubory()
       ' The focus is restored by row position, not by file key, so after a deletion it lands on
       ' whichever row now has that position.
-      Dim ids As Integer = gwSubory.FocusedRowHandle
+      Dim handle As Integer = gwSubory.FocusedRowHandle
       LoadSubory()
-      gwSubory.FocusedRowHandle = ids
+      gwSubory.FocusedRowHandle = handle
       ' Turning MultiSelect off and on clears the selection left from before the reload, so only
       ' the focused row ends up selected.
       gwSubory.OptionsSelection.MultiSelect = False
