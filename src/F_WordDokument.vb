@@ -94,16 +94,16 @@ Partial Public Class F_WordDokument
         If vzor Is Nothing Then Return
         ' The confirmation covers only the exact template and data shown, so any change clears it.
         potvrdene.Checked = False
-        Dim upozorneniá = vzor.Upozornenie
+        Dim upozornenia = vzor.Upozornenie
         Dim typ = WordDokumentGenerator.Hodnota(_row, "OdbSukrOsoba")
         ' The mismatch warning appears only when the contract value parses as a Boolean and the
         ' template is for the other customer type; other text and a template for any customer add
         ' no warning.
         If typ <> "" Then
             Dim consumer As Boolean
-            If Boolean.TryParse(typ, consumer) AndAlso vzor.TypZakaznika = If(consumer, "company", "consumer") Then upozorneniá &= Environment.NewLine & "Typ zákazníka v zmluve sa líši od vybraného vzoru. Overte výber."
+            If Boolean.TryParse(typ, consumer) AndAlso vzor.TypZakaznika = If(consumer, "company", "consumer") Then upozornenia &= Environment.NewLine & "Typ zákazníka v zmluve sa líši od vybraného vzoru. Overte výber."
         End If
-        upozornenie.Text = "Prázdne nepovinné údaje zostanú prázdne. Dátum podpisu/odovzdania a cenu s DPH zadajte podľa zákazky. Pevné obchodné podmienky sa preberajú z pôvodného vzoru." & Environment.NewLine & upozorneniá
+        upozornenie.Text = "Prázdne nepovinné údaje zostanú prázdne. Dátum podpisu/odovzdania a cenu s DPH zadajte podľa zákazky. Pevné obchodné podmienky sa preberajú z pôvodného vzoru." & Environment.NewLine & upozornenia
         ' Instalments are computed before the rows are built, so the read-only payment rows show
         ' current values.
         WordDokumentGenerator.VypocitajPlatby(vzor, _values)
