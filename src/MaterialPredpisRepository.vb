@@ -46,7 +46,7 @@ Public Class MaterialPredpisRepository
     End Function
 
     Public Shared Sub OverPolozky(ByVal table As DataTable, ByVal stav As String)
-        Dim originalPoradie As New HashSet(Of Integer)
+        Dim pouzitePoradia As New HashSet(Of Integer)
         Dim pocet = 0
         For Each row As DataRow In table.Rows
             If row.RowState = DataRowState.Deleted Then Continue For
@@ -54,7 +54,7 @@ Public Class MaterialPredpisRepository
             Dim poradie As Integer
             ' HashSet.Add returns False for a repeated order, so duplicates fail here. Deleted
             ' rows are skipped above, so their order numbers may be reused.
-            If Not (Integer.TryParse(Convert.ToString(row("Poradie")), poradie) AndAlso poradie > 0 AndAlso originalPoradie.Add(poradie)) Then
+            If Not (Integer.TryParse(Convert.ToString(row("Poradie")), poradie) AndAlso poradie > 0 AndAlso pouzitePoradia.Add(poradie)) Then
                 Throw New ArgumentException("Každá položka musí mať kladné a jedinečné poradie.")
             End If
             If Not (Convert.ToString(row("Typ")) = "Materiál" OrElse Convert.ToString(row("Typ")) = "Príslušenstvo") Then
