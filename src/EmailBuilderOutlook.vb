@@ -87,8 +87,7 @@ Public Class EmailBuilderOutlook
                                 "Pokračovať bez nich?"
 
             ' Declining here aborts completely, and no mail is created.
-            Dim canContinue As Boolean = ConfirmCallback.Invoke(msg)
-            If (canContinue = False) Then
+            If ConfirmCallback.Invoke(msg) = False Then
                 Return
             End If
         End If

@@ -457,11 +457,9 @@ Partial Public Class F_PracPost
          Dim MyFiles() As String
          MyFiles = e.Data.GetData(DataFormats.FileDrop)
          For Each file As String In MyFiles
-            Dim path As String
-            path = System.IO.Path.GetFullPath(file)
             ' The result for each file is not checked; the list is reloaded once after all files,
             ' so a failed file simply does not appear.
-            M_Subory.PridatKomplSuborDragDrop(8, F_Main.LoginUser.KodUser, _KodPracPost, path, Nothing)
+            M_Subory.PridatKomplSuborDragDrop(8, F_Main.LoginUser.KodUser, _KodPracPost, System.IO.Path.GetFullPath(file), Nothing)
          Next
          ObnovitSubory()
       Catch ex As Exception
@@ -471,11 +469,10 @@ Partial Public Class F_PracPost
 
    Private Sub gwSubory_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles gwSubory.DoubleClick
       Try
-         Dim view As GridView = Me.gwSubory
          ' Hit-testing the mouse position means a double-click on a header, an empty area or the
          ' filter row does not open a file.
-         Dim hi As GridHitInfo = view.CalcHitInfo(view.GridControl.PointToClient(MousePosition))
-         If (hi.InRowCell And Not view.IsFilterRow(hi.RowHandle)) Then
+         Dim hi As GridHitInfo = gwSubory.CalcHitInfo(grSubory.PointToClient(MousePosition))
+         If (hi.InRowCell And Not gwSubory.IsFilterRow(hi.RowHandle)) Then
             OtvSubor()
          End If
       Catch ex As Exception
@@ -541,7 +538,7 @@ Partial Public Class F_PracPost
       Try
          ' Rejects a user already assigned to this position, so the insert below never adds a
          ' duplicate pair.
-         Dim kod = M_Rozne.hodn_z_tab_null("T_Uzivatel_PracPosty", "KodUziv", "KodUziv = " & CStr(kprac) & " and KodPracPoz = " & _KodPracPost)
+         Dim kod = M_Rozne.hodn_z_tab_null("T_Uzivatel_PracPosty", "KodUziv", "KodUziv = " & kprac & " and KodPracPoz = " & _KodPracPost)
          If Not M_Rozne.prazdna(kod) Then
             DevExpress.XtraEditors.XtraMessageBox.Show("Tento užívateľ už je do tejto pracovnej pozície zaradený.", "Upozornenie.", MessageBoxButtons.OK)
             Return False
@@ -585,7 +582,7 @@ Partial Public Class F_PracPost
    Private Sub DelPrac(ByVal kprac As Integer)
       Try
 
-         Dim vr = M_Rozne.DeleteZazn("T_Uzivatel_PracPosty", "KodUziv = " & CStr(kprac) & " and KodPracPoz = " & _KodPracPost, True)
+         Dim vr = M_Rozne.DeleteZazn("T_Uzivatel_PracPosty", "KodUziv = " & kprac & " and KodPracPoz = " & _KodPracPost, True)
          ' The list is reloaded only when the delete reports a positive result; an empty or zero
          ' result leaves it as it is.
          If Not M_Rozne.prazdna(vr) AndAlso vr > 0 Then
