@@ -150,7 +150,7 @@ Public NotInheritable Class WordDokumentGenerator
             End If
             ' Braces could form a new marker. NUL cannot be written to XML, and line breaks do
             ' not render as breaks inside w:t.
-            If text.Contains("{{") OrElse text.Contains("}}") OrElse text.IndexOfAny(New Char() {Chr(0), Chr(10), Chr(13)}) >= 0 Then upozornenia.Add("Neplatný text: " & NazovPola(key))
+            If text.Contains("{{") OrElse text.Contains("}}") OrElse text.IndexOfAny(New Char() {ControlChars.NullChar, ControlChars.Lf, ControlChars.Cr}) >= 0 Then upozornenia.Add("Neplatný text: " & NazovPola(key))
             If {"CenaBezDPH", "CenaSDPH", "PrvaPlatba", "Doplatok"}.Contains(key) Then
                 Dim castka As Decimal
                 If Not Suma(text, castka) OrElse castka <= 0D Then upozornenia.Add("Zadajte kladnú sumu: " & NazovPola(key))
